@@ -1,0 +1,110 @@
+''' <summary>
+''' Progress window for the current flash. The live instance is kept in mInstance until Done clears
+''' it.
+''' </summary>
+Public Class FlashProgress
+
+    Private mNumRecords As Integer = 0
+    Private mRecordsFlashed As Integer = 0
+    Private mLoader As Loader = Nothing
+    Private mFlashListData As FlashListData = Nothing
+    Private mState As System.Collections.BitArray
+
+    Private Shared mInstance As FlashProgress = Nothing
+
+    Public Sub New()
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        mLoader = Loader.GetInstance()
+        AddHandler mLoader.FlashProgressChanged, AddressOf OnUpdateProgress
+        AddHandler mLoader.ShowProgressForm, AddressOf OnShowForm
+
+        mFlashListData = FlashListData.GetInstance()
+        AddHandler mFlashListData.DismissProgressForm, AddressOf OnDismissForm
+
+        FlashMessageLabel.Text = mLoader.GetFlashStateMessage()
+        FlashProgressBar.Minimum = 0
+        ' Creating the handle now lets loader events call BeginInvoke while the form is still
+        ' hidden.
+        Me.CreateHandle()
+        mInstance = Me
+
+    End Sub
+
+    Private Delegate Sub UpdateProgressDelegate()
+
+    Private Delegate Sub ShowFormDelegate()
+
+    Private Sub UpdateProgress()
+
+        FlashMessageLabel.Text = mLoader.GetFlashStateMessage()
+        mState = mLoader.GetState()
+        ' Bit 4 means the flash has finished, so the form unhooks, clears the loader flag and
+        ' disposes itself. Records are read only while bit 2 is set.
+        If (mState(4)) Then
+
+            Done()
+
+        Else
+            'update the progress bar
+
+            FlashProgressBar.Maximum = mLoader.getNumRecords()
+
+            If (mState(2)) Then
+                mRecordsFlashed = mLoader.viewNumRecordsFlashed()
+                ' Value outside Minimum..Maximum throws, so the count is clamped. With 200
+                ' records, a reported 205 shows as 200.
+                If (mRecordsFlashed > FlashProgressBar.Maximum) Then
+                    mRecordsFlashed = FlashProgressBar.Maximum
+                End If
+                If (mRecordsFlashed < FlashProgressBar.Minimum) Then
+                    mRecordsFlashed = FlashProgressBar.Minimum
+                End If
+                FlashProgressBar.Value = mRecordsFlashed
+            End If
+
+        End If
+
+    End Sub
+
+    Private Sub Done()
+
+        mLoader.ClearFlashComplete()
+        RemoveHandler mLoader.FlashProgressChanged, AddressOf OnUpdateProgress
+        RemoveHandler mLoader.ShowProgressForm, AddressOf OnShowForm
+        mInstance = Nothing
+
+        Me.Dispose()
+
+    End Sub
+
+    Private Sub OnUpdateProgress()
+
+        BeginInvoke(New UpdateProgressDelegate(AddressOf UpdateProgress))
+
+    End Sub
+
+    Private Sub OnShowForm()
+        BeginInvoke(New ShowFormDelegate(AddressOf ShowForm))
+    End Sub
+
+    Private Sub ShowForm()
+        Me.Location = New Point(MainGUIForm.Location.X, MainGUIForm.Location.Y + MainGUIForm.Size.Height + 5)
+        Me.Show()
+    End Sub
+
+    Private Delegate Sub DismissFormDelegate()
+
+    Private Sub OnDismissForm()
+        ' After Done, mInstance is Nothing, so a late dismiss never posts to a disposed form.
+        If (Not (mInstance Is Nothing)) Then
+            BeginInvoke(New DismissFormDelegate(AddressOf DismissForm))
+        End If
+    End Sub
+
+    Private Sub DismissForm()
+        Me.Hide()
+    End Sub
+
+End Class
