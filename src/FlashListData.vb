@@ -236,7 +236,7 @@ Public Class FlashListData
                 mLoader.WriteFlash()
 
                 ' Polls every 10 ms until the loader reports FlashComplete.
-                While (mLoader.GetState()(State.FlashComplete) = False)
+                While (mLoader.GetState()(Loader.FLASH_COMPLETE) = False)
                     Thread.Sleep(10)
                 End While
                 RaiseEvent DismissProgressForm()

@@ -40,8 +40,9 @@ Public Class FlashProgress
 
         FlashMessageLabel.Text = mLoader.GetFlashStateMessage()
         mState = mLoader.GetState()
-        ' Bit 4 means the flash has finished, so the form unhooks, clears the loader flag and
-        ' disposes itself. Records are read only while bit 2 is set.
+        ' Bit 4 means the flash has finished, so the form unhooks and disposes itself. The bit
+        ' stays set for FlashListData.DoFlash, which waits on it and clears it. Records are read
+        ' only while bit 2 is set.
         If (mState(4)) Then
 
             Done()
@@ -70,7 +71,6 @@ Public Class FlashProgress
 
     Private Sub Done()
 
-        mLoader.ClearFlashComplete()
         RemoveHandler mLoader.FlashProgressChanged, AddressOf OnUpdateProgress
         RemoveHandler mLoader.ShowProgressForm, AddressOf OnShowForm
         mInstance = Nothing

@@ -87,9 +87,9 @@ Public Class Listener
                 numbytes = mListenSocket.Receive(Buffer)
             Catch e As SocketException
                 numbytes = 0
-                ' 10060 is the Winsock timeout code. Any other socket error escapes and ends the
-                ' thread.
-                If (e.ErrorCode <> 10060) Then 'time out
+                ' The receive timeout is 10060 on Windows and 10035 (would block) under Mono. Any
+                ' other socket error escapes and ends the thread.
+                If (e.ErrorCode <> 10060 AndAlso e.ErrorCode <> 10035) Then 'time out
                     Throw e
                 End If
             End Try

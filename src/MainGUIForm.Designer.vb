@@ -99,7 +99,7 @@ Partial Class MainGUIForm
         '
         'FilenameLabel
         '
-        Me.FilenameLabel.Anchor = System.Windows.Forms.AnchorStyles.Left
+        Me.FilenameLabel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.FilenameLabel.AutoSize = True
         Me.FilenameLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.FilenameLabel.Location = New System.Drawing.Point(6, 24)

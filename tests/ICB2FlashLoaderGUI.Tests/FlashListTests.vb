@@ -1,0 +1,89 @@
+''' <summary>Jobs 5 and 6: opening a flash list and flashing it from the Flash List View.</summary>
+<Collection("Program")>
+Public Class FlashListTests
+
+    Private Const Hex As String = ":10000000112233445566778899AABBCCDDEEFF0011"
+    Private mProgram As ProgramFixture
+
+    Public Sub New(ByVal program As ProgramFixture)
+        mProgram = program
+    End Sub
+
+    ''' <summary>Opens the list as File > Open Flash List does and returns the view it shows, or Nothing.</summary>
+    Private Function Open(ByVal list As FlashListData, ByVal fls As String) As FlashListView
+        Dim before() As FlashListView = mProgram.OnUI(Function() Application.OpenForms.OfType(Of FlashListView)().ToArray())
+        mProgram.OnUI(Sub() list.Filename = fls)
+        Return mProgram.OnUI(Function() Application.OpenForms.OfType(Of FlashListView)().Except(before).FirstOrDefault())
+    End Function
+
+    Private Function Rows(ByVal view As FlashListView) As String()
+        Return mProgram.OnUI(Function() view.FlashListGridView.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join(" ", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) c.Value))).ToArray())
+    End Function
+
+    <Fact>
+    Public Sub OpeningAListShowsOneRowPerBoardLineNotYetFlashed()
+        Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
+        Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job5.fls", "# boards", "127.0.0.21,a.hex", "", "127.0.0.22,b.hex" & vbTab & " # second"))
+
+        Assert.Equal({"127.0.0.21 a.hex Not Yet Flashed", "127.0.0.22 b.hex Not Yet Flashed"}, Rows(view))
+        mProgram.OnUI(AddressOf list.Delete)
+    End Sub
+
+    <Theory>
+    <InlineData("127.0.0.21,b.hex", "Duplicate IP")>
+    <InlineData("127.0.0.22,a.hex", "Duplicate Filename")>
+    Public Sub ARepeatedAddressOrFileNameStopsTheLoad(ByVal secondLine As String, ByVal caption As String)
+        Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
+        Dim view As FlashListView = Nothing
+        Dim fls As String = ProgramFixture.TempFile(caption & ".fls", "127.0.0.21,a.hex", secondLine)
+
+        Assert.Equal(caption, mProgram.CloseMessageBoxOf(Sub() view = Open(list, fls)))
+        Assert.Null(view)
+        Assert.Equal("", list.Filename)
+    End Sub
+
+    <Fact>
+    Public Sub StartFlashesTheBoardsOneAfterAnotherPastAFileThatFailsToLoad()
+        Using second As New Board("127.0.0.24"), third As New Board("127.0.0.25")
+            Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
+            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6.fls",
+                                                 "127.0.0.23,/nonexistent/job6.hex",
+                                                 "127.0.0.24," & ProgramFixture.TempFile("job6-second.hex", Hex),
+                                                 "127.0.0.25," & ProgramFixture.TempFile("job6-third.hex", Hex)))
+
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+            Assert.Equal("Abort", mProgram.OnUI(Function() view.StartButton.Text))
+
+            Assert.True(ProgramFixture.WaitFor(AddressOf list.FlashListComplete, 60))
+            Assert.Equal({FlashListData.FlashItem.FileLoadFailed, FlashListData.FlashItem.FlashSuccess, FlashListData.FlashItem.FlashSuccess}, list.FlashList.Select(Function(i) i.Status))
+            Assert.Contains(Hex, second.Lines)
+            Assert.Contains(Hex, third.Lines)
+            Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() view.StartButton.Text) = "Done"))
+            Assert.Equal({"FLASH FAILED. Flash file load failure.", "Flash Complete", "Flash Complete"}, Rows(view).Select(Function(r) r.Substring(r.IndexOf(".hex ") + 5)))
+
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+            Assert.True(view.IsDisposed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AbortStopsBeforeTheNextBoard()
+        Using first As New Board("127.0.0.26"), second As New Board("127.0.0.27")
+            Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
+            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6-abort.fls",
+                                                 "127.0.0.26," & ProgramFixture.TempFile("job6-first.hex", Hex),
+                                                 "127.0.0.27," & ProgramFixture.TempFile("job6-next.hex", Hex)))
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+            Assert.True(ProgramFixture.WaitFor(Function() first.Lines.Contains("begin flash")))
+
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+
+            Assert.True(ProgramFixture.WaitFor(AddressOf list.FlashListComplete))
+            Assert.Equal({FlashListData.FlashItem.FlashSuccess, FlashListData.FlashItem.NotYetFlashed}, list.FlashList.Select(Function(i) i.Status))
+            Assert.DoesNotContain("begin flash", second.Lines)
+            Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() view.StartButton.Text) = "Done"))
+            mProgram.OnUI(AddressOf list.Delete)
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,127 @@
+Imports System.Diagnostics
+
+''' <summary>
+''' The program as the tests join it: its main window opened as My.Application opens it (the
+''' default MainGUIForm) and run by a message loop on a thread of its own. Loader, Listener and
+''' FlashListData are singletons, so every test class shares this one and the tests run one at a time.
+''' </summary>
+Public Class ProgramFixture
+    Implements IDisposable
+
+    Private mMain As MainGUIForm
+    ''' <summary>What the window showed when it opened: title, IP field, Select File and Write File enabled.</summary>
+    Public StartView As String
+
+    Public Sub New()
+        Dim shown As New ManualResetEvent(False)
+        Dim ui As New Thread(Sub()
+                                 mMain = Global.ICB2_Flash_Loader_GUI.My.MyProject.Forms.MainGUIForm
+                                 AddHandler mMain.Shown, Sub()
+                                                             StartView = String.Join(" ", mMain.Text, mMain.Controls.Find("IpAddressControl", True)(0).Text,
+                                                                                     mMain.FilenameButton.Enabled, mMain.FlashButton.Enabled)
+                                                             shown.Set()
+                                                         End Sub
+                                 Application.Run(mMain)
+                             End Sub)
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.IsBackground = True
+        ui.Start()
+        shown.WaitOne()
+    End Sub
+
+    Public ReadOnly Property Main() As MainGUIForm
+        Get
+            Return mMain
+        End Get
+    End Property
+
+    ''' <summary>Runs the action on the window's thread, as a click or key press would.</summary>
+    Public Sub OnUI(ByVal action As Action)
+        mMain.Invoke(action)
+    End Sub
+
+    Public Function OnUI(Of T)(ByVal getter As Func(Of T)) As T
+        Return CType(mMain.Invoke(getter), T)
+    End Function
+
+    ''' <summary>Starts the action on the window's thread, then closes the message box it shows.</summary>
+    Public Function CloseMessageBoxOf(ByVal action As Action) As String
+        Dim started As IAsyncResult = mMain.BeginInvoke(action)
+        Dim caption As String = CloseMessageBox()
+        mMain.EndInvoke(started)
+        Return caption
+    End Function
+
+    ''' <summary>Waits for a message box on any thread, closes it and returns its caption.</summary>
+    Public Shared Function CloseMessageBox() As String
+        Dim box As Form = Nothing
+        WaitFor(Function()
+                    box = Application.OpenForms.Cast(Of Form)().ToArray().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                    Return box IsNot Nothing
+                End Function)
+        Dim caption As String = box.Text
+        box.Invoke(New Action(AddressOf box.Close))
+        Return caption
+    End Function
+
+    Public Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 20) As Boolean
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(seconds)
+        While Not condition()
+            If DateTime.Now > deadline Then Return False
+            Thread.Sleep(20)
+        End While
+        Return True
+    End Function
+
+    Public Shared Function TempFile(ByVal name As String, ByVal ParamArray lines() As String) As String
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), name)
+        File.WriteAllLines(path, lines)
+        Return path
+    End Function
+
+    ''' <summary>The program ends by closing its window, which shuts the loader down.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        OnUI(AddressOf mMain.Close)
+    End Sub
+End Class
+
+<CollectionDefinition("Program")>
+Public Class ProgramCollection
+    Implements ICollectionFixture(Of ProgramFixture)
+End Class
+
+''' <summary>The board stand-in from stubs/ICB2Board, started as its own process on a loopback address.</summary>
+Public Class Board
+    Implements IDisposable
+
+    Private mProcess As Process
+    Private mLines As New List(Of String)
+
+    Public Sub New(ByVal address As String, Optional ByVal version As String = "ICB2 test board")
+        Dim exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ICB2Board.exe")
+        mProcess = New Process()
+        mProcess.StartInfo = New ProcessStartInfo("mono", """" & exe & """ " & address & " """ & version & """")
+        mProcess.StartInfo.UseShellExecute = False
+        mProcess.StartInfo.RedirectStandardOutput = True
+        AddHandler mProcess.OutputDataReceived, Sub(s, e)
+                                                    If e.Data IsNot Nothing Then SyncLock mLines : mLines.Add(e.Data) : End SyncLock
+                                                End Sub
+        mProcess.Start()
+        mProcess.BeginOutputReadLine()
+        ProgramFixture.WaitFor(Function() Lines.Length > 0)
+    End Sub
+
+    ''' <summary>What the board printed: its start line, then "begin flash" and each record it kept.</summary>
+    Public ReadOnly Property Lines() As String()
+        Get
+            SyncLock mLines
+                Return mLines.ToArray()
+            End SyncLock
+        End Get
+    End Property
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mProcess.Kill()
+        mProcess.WaitForExit()
+    End Sub
+End Class
