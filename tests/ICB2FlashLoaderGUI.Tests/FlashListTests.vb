@@ -16,6 +16,11 @@ Public Class FlashListTests
         Return mProgram.OnUI(Function() Application.OpenForms.OfType(Of FlashListView)().Except(before).FirstOrDefault())
     End Function
 
+    ''' <summary>A list line for the board at the address, with a one-record hex file of its own.</summary>
+    Private Function Entry(ByVal address As String) As String
+        Return address & "," & ProgramFixture.TempFile(address & ".hex", Hex)
+    End Function
+
     Private Function Rows(ByVal view As FlashListView) As String()
         Return mProgram.OnUI(Function() view.FlashListGridView.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join(" ", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) c.Value))).ToArray())
     End Function
@@ -46,10 +51,7 @@ Public Class FlashListTests
     Public Sub StartFlashesTheBoardsOneAfterAnotherPastAFileThatFailsToLoad()
         Using second As New Board("127.0.0.24"), third As New Board("127.0.0.25")
             Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
-            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6.fls",
-                                                 "127.0.0.23,/nonexistent/job6.hex",
-                                                 "127.0.0.24," & ProgramFixture.TempFile("job6-second.hex", Hex),
-                                                 "127.0.0.25," & ProgramFixture.TempFile("job6-third.hex", Hex)))
+            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6.fls", "127.0.0.23,/nonexistent/job6.hex", Entry("127.0.0.24"), Entry("127.0.0.25")))
 
             mProgram.OnUI(AddressOf view.StartButton.PerformClick)
             Assert.Equal("Abort", mProgram.OnUI(Function() view.StartButton.Text))
@@ -70,9 +72,7 @@ Public Class FlashListTests
     Public Sub AbortStopsBeforeTheNextBoard()
         Using first As New Board("127.0.0.26"), second As New Board("127.0.0.27")
             Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
-            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6-abort.fls",
-                                                 "127.0.0.26," & ProgramFixture.TempFile("job6-first.hex", Hex),
-                                                 "127.0.0.27," & ProgramFixture.TempFile("job6-next.hex", Hex)))
+            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6-abort.fls", Entry("127.0.0.26"), Entry("127.0.0.27")))
             mProgram.OnUI(AddressOf view.StartButton.PerformClick)
             Assert.True(ProgramFixture.WaitFor(Function() first.Lines.Contains("begin flash")))
 
