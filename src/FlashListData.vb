@@ -8,7 +8,8 @@ Public Class FlashListData
     Private mFilename As String
     ''' <summary>
     ''' One Thread object per instance, and a Thread can be started only once, so StartFlash must be
-    ''' called at most once per FlashListData.
+    ''' called at most once per FlashListData. Delete lets go of the instance, so the next
+    ''' GetInstance makes a fresh one.
     ''' </summary>
     Private mFlashThread As Thread
     ''' <summary>
@@ -81,6 +82,7 @@ Public Class FlashListData
 
     Public Sub Delete()
         mKeepFlashing = 0
+        mInstance = Nothing
         If (mView IsNot Nothing) Then
             mView.Delete()
         End If
@@ -146,12 +148,14 @@ Public Class FlashListData
             'Parse comma-delimited file
             Try
                 items = str.Split(","c)
+                'The second item might have a # and a comment after it.
+                i = items(1).IndexOf("#"c)
             Catch ex As Exception
                 errcount += 1
                 ' The third unparsable line abandons the whole list. The first two are only
                 ' reported.
                 If (errcount > 2) Then
-                    MessageBox.Show("Giving up trying to parse: " & mFilename, _
+                    MessageBox.Show("Giving up trying to parse: " & listFile, _
                                     "Can't Parse File", MessageBoxButtons.OK)
                     FlashList.Clear()
                     ParseFile = False
@@ -176,8 +180,6 @@ Public Class FlashListData
                 End If
             Next
 
-            'The second item might have a # and a comment after it.
-            i = items(1).IndexOf("#"c)
             ' Tabs and trailing spaces are cleaned only when a # comment is present, so the
             ' filename compared below is the trimmed one.
             If (i <> -1) Then

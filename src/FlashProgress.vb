@@ -73,6 +73,7 @@ Public Class FlashProgress
 
         RemoveHandler mLoader.FlashProgressChanged, AddressOf OnUpdateProgress
         RemoveHandler mLoader.ShowProgressForm, AddressOf OnShowForm
+        RemoveHandler mFlashListData.DismissProgressForm, AddressOf OnDismissForm
         mInstance = Nothing
 
         Me.Dispose()
@@ -97,7 +98,7 @@ Public Class FlashProgress
     Private Delegate Sub DismissFormDelegate()
 
     Private Sub OnDismissForm()
-        ' After Done, mInstance is Nothing, so a late dismiss never posts to a disposed form.
+        ' Done takes this handler off, so a disposed form never posts here.
         If (Not (mInstance Is Nothing)) Then
             BeginInvoke(New DismissFormDelegate(AddressOf DismissForm))
         End If

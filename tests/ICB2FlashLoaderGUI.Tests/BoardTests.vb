@@ -37,7 +37,7 @@ Public Class BoardTests
     Public Sub WriteFileToFlashSendsEveryLineAfterTheLastWasAcknowledgedThenReboots()
         Dim lines() As String = {":10000000112233445566778899AABBCCDDEEFF0011", ":10001000FFEEDDCCBBAA99887766554433221100FF", ":00000001FF"}
         Using board As New Board("127.0.0.12")
-            Dim progress As FlashProgress = WriteFileToFlash("127.0.0.12", "job4.hex", lines)
+            Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.12", "job4.hex", lines)
 
             Assert.True(ProgramFixture.WaitFor(Function() mLoader.GetState()(Loader.FLASH_COMPLETE)))
             Assert.True(ProgramFixture.WaitFor(Function() progress.IsDisposed))
@@ -51,7 +51,7 @@ Public Class BoardTests
     <Fact>
     Public Sub ARecordOfAnInvalidTypeAbortsTheFlash()
         Using board As New Board("127.0.0.13")
-            Dim progress As FlashProgress = WriteFileToFlash("127.0.0.13", "job4-0A.hex", ":10000000112233445566778899AABBCCDDEEFF0011", ":0200000A1234AA", ":00000001FF")
+            Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.13", "job4-0A.hex", ":10000000112233445566778899AABBCCDDEEFF0011", ":0200000A1234AA", ":00000001FF")
 
             Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() progress.FlashMessageLabel.Text) = "Invalid hex record type. Flash aborted."))
             Assert.True(mLoader.GetState()(Loader.FLASH_FAILED))
@@ -59,21 +59,6 @@ Public Class BoardTests
             Assert.DoesNotContain(":00000001FF", board.Lines)
         End Using
     End Sub
-
-    ''' <summary>Sets the board's address and the file, clicks Write File to Flash and returns the progress window that opens.</summary>
-    Private Function WriteFileToFlash(ByVal address As String, ByVal name As String, ByVal ParamArray lines() As String) As FlashProgress
-        Assert.True(mLoader.setICB2IPAddr(IPAddress.Parse(address)))
-        Assert.True(mLoader.SetFilename(ProgramFixture.TempFile(name, lines)))
-        Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() mProgram.Main.FlashButton.Enabled)))
-        Dim before() As FlashProgress = mProgram.OnUI(Function() Application.OpenForms.OfType(Of FlashProgress)().ToArray())
-        mProgram.OnUI(AddressOf mProgram.Main.FlashButton.PerformClick)
-        Dim progress As FlashProgress = Nothing
-        Assert.True(ProgramFixture.WaitFor(Function()
-                                               progress = mProgram.OnUI(Function() Application.OpenForms.OfType(Of FlashProgress)().Except(before).FirstOrDefault())
-                                               Return progress IsNot Nothing
-                                           End Function))
-        Return progress
-    End Function
 
     <Fact>
     Public Sub DeserializeStringReadsToTheZeroByteAndLeavesTheIndexPastIt()

@@ -48,6 +48,30 @@ Public Class FlashListTests
     End Sub
 
     <Fact>
+    Public Sub ALineWithoutACommaIsReportedAndTheThirdGivesUpOnTheFile()
+        Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
+        Dim view As FlashListView = Nothing
+        Dim fls As String = ProgramFixture.TempFile("no-comma.fls", "127.0.0.21 a.hex", "127.0.0.22,b.hex")
+
+        Assert.Equal("Parse Error", mProgram.CloseMessageBoxOf(Sub() view = Open(list, fls)))
+        Assert.Equal({"127.0.0.22 b.hex Not Yet Flashed"}, Rows(view))
+        mProgram.OnUI(AddressOf list.Delete)
+
+        view = Nothing
+        fls = ProgramFixture.TempFile("three-no-comma.fls", "127.0.0.21 a.hex", "127.0.0.22 b.hex", "127.0.0.23 c.hex", "127.0.0.24,d.hex")
+        Dim text As String = Nothing
+        Dim started As IAsyncResult = mProgram.Main.BeginInvoke(New Action(Sub() view = Open(list, fls)))
+        Assert.Equal("Parse Error", ProgramFixture.CloseMessageBox(text))
+        Assert.Equal("Unparsable entry: 127.0.0.21 a.hex. Continuing to next line.", text)
+        Assert.Equal("Parse Error", ProgramFixture.CloseMessageBox())
+        Assert.Equal("Can't Parse File", ProgramFixture.CloseMessageBox(text))
+        mProgram.Main.EndInvoke(started)
+        Assert.Equal("Giving up trying to parse: " & fls, text)
+        Assert.Null(view)
+        Assert.Empty(list.FlashList)
+    End Sub
+
+    <Fact>
     Public Sub StartFlashesTheBoardsOneAfterAnotherPastAFileThatFailsToLoad()
         Using second As New Board("127.0.0.24"), third As New Board("127.0.0.25")
             Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
@@ -83,6 +107,45 @@ Public Class FlashListTests
             Assert.DoesNotContain("begin flash", second.Lines)
             Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() view.StartButton.Text) = "Done"))
             mProgram.OnUI(AddressOf list.Delete)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AfterAListIsDoneTheNextListOpenedFlashesItsBoard()
+        Using board As New Board("127.0.0.29")
+            Dim first As FlashListData = mProgram.OnUI(Function() FlashListData.GetInstance())
+            Dim view As FlashListView = Open(first, ProgramFixture.TempFile("first.fls", "127.0.0.28,/nonexistent/first.hex"))
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+            Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() view.StartButton.Text) = "Done"))
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+
+            Dim second As FlashListData = mProgram.OnUI(Function() FlashListData.GetInstance())
+            view = Open(second, ProgramFixture.TempFile("second.fls", Entry("127.0.0.29")))
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+
+            Assert.True(ProgramFixture.WaitFor(AddressOf second.FlashListComplete, 60))
+            Assert.Equal(FlashListData.FlashItem.FlashSuccess, second.FlashList(0).Status)
+            Assert.Contains(Hex, board.Lines)
+            mProgram.OnUI(AddressOf second.Delete)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AListFlashedAfterASingleWriteDismissesOnlyItsOwnProgressWindow()
+        Using singleBoard As New Board("127.0.0.30"), listed As New Board("127.0.0.31")
+            Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.30", "single.hex", Hex)
+            Assert.True(ProgramFixture.WaitFor(Function() progress.IsDisposed))
+            Dim list As FlashListData = mProgram.OnUI(Function() FlashListData.GetInstance())
+            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("after-single.fls", Entry("127.0.0.31")))
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+            ' The window's thread is held busy, as by a slow screen, until DoFlash has moved past the
+            ' board, so the list's progress window is still live when DismissProgressForm is raised.
+            mProgram.Main.BeginInvoke(New Action(Sub() ProgramFixture.WaitFor(Function() list.FlashList(0).Status = FlashListData.FlashItem.FlashSuccess, 60)))
+
+            Assert.True(ProgramFixture.WaitFor(AddressOf list.FlashListComplete, 60))
+            Assert.Equal(FlashListData.FlashItem.FlashSuccess, list.FlashList(0).Status)
+            Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() view.StartButton.Text) = "Done"))
+            mProgram.OnUI(AddressOf view.StartButton.PerformClick)
         End Using
     End Sub
 

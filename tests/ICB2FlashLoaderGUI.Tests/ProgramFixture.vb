@@ -1,4 +1,5 @@
 Imports System.Diagnostics
+Imports System.Net
 
 ''' <summary>
 ''' The program as the tests join it: its main window opened as My.Application opens it (the
@@ -52,14 +53,15 @@ Public Class ProgramFixture
         Return caption
     End Function
 
-    ''' <summary>Waits for a message box on any thread, closes it and returns its caption.</summary>
-    Public Shared Function CloseMessageBox() As String
+    ''' <summary>Waits for a message box on any thread, closes it and returns its caption, and its message in text.</summary>
+    Public Shared Function CloseMessageBox(Optional ByRef text As String = Nothing) As String
         Dim box As Form = Nothing
         WaitFor(Function()
                     box = Application.OpenForms.Cast(Of Form)().ToArray().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
                     Return box IsNot Nothing
                 End Function)
         Dim caption As String = box.Text
+        text = CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
         box.Invoke(New Action(AddressOf box.Close))
         Return caption
     End Function
@@ -77,6 +79,21 @@ Public Class ProgramFixture
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), name)
         File.WriteAllLines(path, lines)
         Return path
+    End Function
+
+    ''' <summary>Sets the board's address and the file, clicks Write File to Flash and returns the progress window that opens.</summary>
+    Public Function WriteFileToFlash(ByVal address As String, ByVal name As String, ByVal ParamArray lines() As String) As FlashProgress
+        Assert.True(Loader.GetInstance().setICB2IPAddr(IPAddress.Parse(address)))
+        Assert.True(Loader.GetInstance().SetFilename(TempFile(name, lines)))
+        Assert.True(WaitFor(Function() OnUI(Function() Main.FlashButton.Enabled)))
+        Dim before() As FlashProgress = OnUI(Function() Application.OpenForms.OfType(Of FlashProgress)().ToArray())
+        OnUI(AddressOf Main.FlashButton.PerformClick)
+        Dim progress As FlashProgress = Nothing
+        Assert.True(WaitFor(Function()
+                                progress = OnUI(Function() Application.OpenForms.OfType(Of FlashProgress)().Except(before).FirstOrDefault())
+                                Return progress IsNot Nothing
+                            End Function))
+        Return progress
     End Function
 
     ''' <summary>The program ends by closing its window, which shuts the loader down.</summary>
