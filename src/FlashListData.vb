@@ -110,7 +110,7 @@ Public Class FlashListData
             Return mFilename
         End Get
         Set(ByVal Value As String)
-            ' On a failed parse, mFilename becomes "" and the previous view is kept.
+            ' On a failed parse, mFilename becomes "" and no view is made.
             If (ParseFile(Value)) Then
                 mFilename = Value
                 mView = New FlashListView(Me)
@@ -150,6 +150,8 @@ Public Class FlashListData
                 items = str.Split(","c)
                 'The second item might have a # and a comment after it.
                 i = items(1).IndexOf("#"c)
+                'The first item must be an IP address, as DoFlash parses it.
+                System.Net.IPAddress.Parse(items(0))
             Catch ex As Exception
                 errcount += 1
                 ' The third unparsable line abandons the whole list. The first two are only
@@ -158,6 +160,7 @@ Public Class FlashListData
                     MessageBox.Show("Giving up trying to parse: " & listFile, _
                                     "Can't Parse File", MessageBoxButtons.OK)
                     FlashList.Clear()
+                    sr.Close()
                     ParseFile = False
                     Exit Function
                 Else
@@ -175,6 +178,7 @@ Public Class FlashListData
                     MessageBox.Show("Duplicate IP: " & items(0).ToString & _
                                         ". Aborting flash list load.", _
                                         "Duplicate IP", MessageBoxButtons.OK)
+                    sr.Close()
                     ParseFile = False
                     Exit Function
                 End If
@@ -194,6 +198,7 @@ Public Class FlashListData
                     MessageBox.Show("Duplicate Filename: " & items(1).ToString & _
                                         ". Aborting flash list load.", _
                                         "Duplicate Filename", MessageBoxButtons.OK)
+                    sr.Close()
                     ParseFile = False
                     Exit Function
                 End If
@@ -202,6 +207,7 @@ Public Class FlashListData
             FlashList.Add(New FlashItem(items(0), items(1)))
         End While
 
+        sr.Close()
         ParseFile = True
     End Function
 

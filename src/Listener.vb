@@ -70,6 +70,7 @@ Public Class Listener
         Try
             mListenSocket.Bind(mListenEndPoint)
         Catch e As Exception
+            mListenSocket.Close()
             mListenSocket = Nothing
             Interlocked.Decrement(mListenerOnline)
             MessageBox.Show("Could not bind a socket to " & mListenEndPoint.ToString(), "Bind Failed", MessageBoxButtons.OK)
@@ -88,10 +89,8 @@ Public Class Listener
             Catch e As SocketException
                 numbytes = 0
                 ' The receive timeout is 10060 on Windows and 10035 (would block) under Mono. Any
-                ' other socket error escapes and ends the thread.
-                If (e.ErrorCode <> 10060 AndAlso e.ErrorCode <> 10035) Then 'time out
-                    Throw e
-                End If
+                ' other socket error, such as a reset left by an earlier datagram, also only ends
+                ' this pass, and listening goes on until Delete stops it.
             End Try
 
             If (numbytes > 0) Then

@@ -33,6 +33,7 @@ Public Class Loader
             mListener.Delete() 'delete Listener
             mListener = Nothing 'set mListener to nothing
         End If
+        If Not mSendSocket Is Nothing Then mSendSocket.Close() 'close the send socket
         Me.Finalize() 'finalize the class object
     End Sub
     '----------------------------------------------------------------------------------------
@@ -117,8 +118,9 @@ Public Class Loader
         ' mFilename must name a readable file. SetFilename only accepts names of files that exist.
         Dim fileInputStream As New StreamReader(mFilename) 'open the file
         While Not fileInputStream.EndOfStream 'while there is more data in the file
-            ' Every line becomes one record, blank lines included.
-            mRecords.Add(fileInputStream.ReadLine) 'add hex record to array
+            ' Every line but a blank one becomes one record.
+            Dim line As String = fileInputStream.ReadLine() 'read the next line
+            If line <> "" Then mRecords.Add(line) 'add hex record to array
         End While
         fileInputStream.Close() 'close the file
         mNumRecords = mRecords.Count 'record number of hex records
@@ -194,6 +196,7 @@ Public Class Loader
             If pingReply.Status <> IPStatus.Success Then pingAttempt += 1 'if ping failed, increment pingAttempt 
             If pingReply.Status = IPStatus.Success Then Exit While 'if ping succeeded, exit
         End While
+        sendPingObj.Dispose() 'release the Ping object
         If pingAttempt >= 5 Then 'if the pings failed, alert user and defer
             MessageBox.Show(addr.ToString & " is not responding. IP unchanged.", "Ping Failed", MessageBoxButtons.OK)
             Return False
@@ -298,7 +301,8 @@ Public Class Loader
         Else
             ' The first character of each line is not sent; the type byte takes its place. For a
             ' 43-character line, recordLength is 42 and the message is 43 bytes: the type byte
-            ' followed by characters 1 to 42. Each line must hold at least one character.
+            ' followed by characters 1 to 42. WriteFlash keeps no blank line, so each record holds at
+            ' least one character.
             Dim recordLength As Integer = mRecords(mNumRecordsFlashed).Length - 1 'get a byte count
             Dim nextRecord() As Byte = System.Text.Encoding.ASCII.GetBytes(mRecords(mNumRecordsFlashed)) 'get a byte array
             ' A VB array bound is the upper index, so this holds Max(recordLength, 64) + 1 bytes,

@@ -45,36 +45,44 @@ Public Class MainGUIForm
 
     Private Sub FilenameButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FilenameButton.Click
 
-        Dim open As OpenFileDialog = New OpenFileDialog()
+        Using open As OpenFileDialog = New OpenFileDialog()
 
-        ' Set filter options.
-        open.Filter = "flashable files (*.hex)|*.hex"
+            ' Set filter options.
+            open.Filter = "flashable files (*.hex)|*.hex"
 
-        If open.ShowDialog(Me) = DialogResult.Cancel Then
-            Return
-        End If
+            If open.ShowDialog(Me) = DialogResult.Cancel Then
+                Return
+            End If
 
-        mLoader.SetFilename(open.FileName)
+            mLoader.SetFilename(open.FileName)
+        End Using
 
     End Sub
 
     Private Sub OpenFlashListToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenFlashListToolStripMenuItem.Click
         ' Launch open file dialog to specify .fls list
-        Dim open As OpenFileDialog = New OpenFileDialog()
+        Using open As OpenFileDialog = New OpenFileDialog()
 
-        ' Set filter options.
-        open.Filter = "flash list files (*.fls)|*.fls"
+            ' Set filter options.
+            open.Filter = "flash list files (*.fls)|*.fls"
 
-        If open.ShowDialog(Me) = DialogResult.Cancel Then
-            Return
-        End If
+            If open.ShowDialog(Me) = DialogResult.Cancel Then
+                Return
+            End If
 
-        ' The flash list object exists only after a .fls file is chosen, which is why closing
-        ' checks it for Nothing.
-        mFlashListData = FlashListData.GetInstance()
+            ' A new list replaces the one opened before: Delete closes its view and stops its run
+            ' after the board being flashed, and GetInstance then makes a fresh list.
+            If (Not mFlashListData Is Nothing) Then
+                mFlashListData.Delete()
+            End If
 
-        ' Set Filename
-        mFlashListData.Filename = open.FileName
+            ' The flash list object exists only after a .fls file is chosen, which is why closing
+            ' checks it for Nothing.
+            mFlashListData = FlashListData.GetInstance()
+
+            ' Set Filename
+            mFlashListData.Filename = open.FileName
+        End Using
     End Sub
 
     Private Sub FlashButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FlashButton.Click

@@ -35,7 +35,8 @@ Public Class BoardTests
 
     <Fact>
     Public Sub WriteFileToFlashSendsEveryLineAfterTheLastWasAcknowledgedThenReboots()
-        Dim lines() As String = {":10000000112233445566778899AABBCCDDEEFF0011", ":10001000FFEEDDCCBBAA99887766554433221100FF", ":00000001FF"}
+        ' The blank line is no record and is not sent.
+        Dim lines() As String = {":10000000112233445566778899AABBCCDDEEFF0011", "", ":10001000FFEEDDCCBBAA99887766554433221100FF", ":00000001FF"}
         Using board As New Board("127.0.0.12")
             Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.12", "job4.hex", lines)
 
@@ -43,7 +44,7 @@ Public Class BoardTests
             Assert.True(ProgramFixture.WaitFor(Function() progress.IsDisposed))
             Assert.Equal("", mLoader.GetFilename())
             ' The board got every line in order, then was asked its version again after the reboot.
-            Dim expected() As String = {"begin flash"}.Concat(lines).Concat({"version asked"}).ToArray()
+            Dim expected() As String = {"begin flash"}.Concat(lines.Where(Function(l) l <> "")).Concat({"version asked"}).ToArray()
             Assert.True(ProgramFixture.WaitFor(Function() board.Lines.SkipWhile(Function(l) l <> "begin flash").SequenceEqual(expected)), String.Join(" | ", board.Lines))
         End Using
     End Sub

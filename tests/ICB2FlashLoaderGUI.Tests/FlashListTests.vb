@@ -48,19 +48,23 @@ Public Class FlashListTests
     End Sub
 
     <Fact>
-    Public Sub ALineWithoutACommaIsReportedAndTheThirdGivesUpOnTheFile()
+    Public Sub ALineWithoutACommaOrAnAddressIsReportedAndTheThirdGivesUpOnTheFile()
         Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
         Dim view As FlashListView = Nothing
-        Dim fls As String = ProgramFixture.TempFile("no-comma.fls", "127.0.0.21 a.hex", "127.0.0.22,b.hex")
+        Dim fls As String = ProgramFixture.TempFile("no-comma.fls", "127.0.0.21 a.hex", "127.0.0.x2,c.hex", "127.0.0.22,b.hex")
+        Dim text As String = Nothing
 
-        Assert.Equal("Parse Error", mProgram.CloseMessageBoxOf(Sub() view = Open(list, fls)))
+        Dim started As IAsyncResult = mProgram.Main.BeginInvoke(New Action(Sub() view = Open(list, fls)))
+        Assert.Equal("Parse Error", ProgramFixture.CloseMessageBox())
+        Assert.Equal("Parse Error", ProgramFixture.CloseMessageBox(text))
+        mProgram.Main.EndInvoke(started)
+        Assert.Equal("Unparsable entry: 127.0.0.x2,c.hex. Continuing to next line.", text)
         Assert.Equal({"127.0.0.22 b.hex Not Yet Flashed"}, Rows(view))
         mProgram.OnUI(AddressOf list.Delete)
 
         view = Nothing
         fls = ProgramFixture.TempFile("three-no-comma.fls", "127.0.0.21 a.hex", "127.0.0.22 b.hex", "127.0.0.23 c.hex", "127.0.0.24,d.hex")
-        Dim text As String = Nothing
-        Dim started As IAsyncResult = mProgram.Main.BeginInvoke(New Action(Sub() view = Open(list, fls)))
+        started = mProgram.Main.BeginInvoke(New Action(Sub() view = Open(list, fls)))
         Assert.Equal("Parse Error", ProgramFixture.CloseMessageBox(text))
         Assert.Equal("Unparsable entry: 127.0.0.21 a.hex. Continuing to next line.", text)
         Assert.Equal("Parse Error", ProgramFixture.CloseMessageBox())
@@ -146,6 +150,32 @@ Public Class FlashListTests
             Assert.Equal(FlashListData.FlashItem.FlashSuccess, list.FlashList(0).Status)
             Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() view.StartButton.Text) = "Done"))
             mProgram.OnUI(AddressOf view.StartButton.PerformClick)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AListOpenedFromTheMenuReplacesTheOneOpenBeforeEvenWhileItFlashes()
+        Using first As New Board("127.0.0.32"), second As New Board("127.0.0.33")
+            Dim views As Func(Of FlashListView()) = Function() mProgram.OnUI(Function() Application.OpenForms.OfType(Of FlashListView)().ToArray())
+            Dim fls As String = ProgramFixture.TempFile("menu.fls", Entry("127.0.0.32"), Entry("127.0.0.33"))
+            mProgram.OpenFlashList(fls)
+            ' A list that fails to load leaves no view of the list before it.
+            Assert.Equal("Duplicate IP", mProgram.OpenFlashList(ProgramFixture.TempFile("menu-duplicate.fls", "127.0.0.32,a.hex", "127.0.0.32,b.hex"), True))
+            Assert.Empty(views())
+
+            mProgram.OpenFlashList(fls)
+            Dim list As FlashListData = FlashListData.GetInstance()
+            mProgram.OnUI(AddressOf views()(0).StartButton.PerformClick)
+            Assert.True(ProgramFixture.WaitFor(Function() first.Lines.Contains("begin flash")))
+            mProgram.OpenFlashList(ProgramFixture.TempFile("menu-next.fls", Entry("127.0.0.34")))
+
+            ' The running list stops after its board in progress; only the new list's view is open.
+            Dim view As FlashListView = Assert.Single(views())
+            Assert.Equal({Entry("127.0.0.34").Replace(",", " ") & " Not Yet Flashed"}, Rows(view))
+            Assert.True(ProgramFixture.WaitFor(AddressOf list.FlashListComplete, 60))
+            Assert.Equal({FlashListData.FlashItem.FlashSuccess, FlashListData.FlashItem.NotYetFlashed}, list.FlashList.Select(Function(i) i.Status))
+            Assert.DoesNotContain("begin flash", second.Lines)
+            mProgram.OnUI(AddressOf FlashListData.GetInstance().Delete)
         End Using
     End Sub
 

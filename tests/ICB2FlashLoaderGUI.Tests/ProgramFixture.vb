@@ -96,6 +96,26 @@ Public Class ProgramFixture
         Return progress
     End Function
 
+    ''' <summary>Clicks File > Open Flash List, picks the file in the dialog that opens and returns the caption of the message box that follows, if one is awaited.</summary>
+    Public Function OpenFlashList(ByVal fls As String, Optional ByVal awaitBox As Boolean = False) As String
+        Dim started As IAsyncResult = mMain.BeginInvoke(New Action(AddressOf mMain.OpenFlashListToolStripMenuItem.PerformClick))
+        Dim dialog As Form = Nothing
+        Assert.True(WaitFor(Function()
+                                dialog = Application.OpenForms.Cast(Of Form)().ToArray().FirstOrDefault(Function(f) f.GetType().Name = "DialogForm")
+                                Return dialog IsNot Nothing
+                            End Function))
+        ' Mono's file dialog keeps its name box and Open button in private fields.
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim owner As Object = dialog.GetType().GetField("owner", flags).GetValue(dialog)
+        dialog.Invoke(New Action(Sub()
+                                     CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(owner), ComboBox).Text = fls
+                                     CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner), Button).PerformClick()
+                                 End Sub))
+        Dim caption As String = If(awaitBox, CloseMessageBox(), Nothing)
+        mMain.EndInvoke(started)
+        Return caption
+    End Function
+
     ''' <summary>The program ends by closing its window, which shuts the loader down.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         OnUI(AddressOf mMain.Close)
