@@ -9,7 +9,7 @@ Public Class FlashListTests
         mProgram = program
     End Sub
 
-    ''' <summary>Opens the list as File > Open Flash List does and returns the view it shows, or Nothing.</summary>
+    ''' <summary>Gives the list its file, as File > Open Flash List does after the dialog, and returns the view it shows, or Nothing.</summary>
     Private Function Open(ByVal list As FlashListData, ByVal fls As String) As FlashListView
         Dim before() As FlashListView = mProgram.OnUI(Function() Application.OpenForms.OfType(Of FlashListView)().ToArray())
         mProgram.OnUI(Sub() list.Filename = fls)
