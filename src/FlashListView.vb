@@ -100,7 +100,7 @@ Public Class FlashListView
     End Sub
 
     ''' <summary>
-    ''' Codes 1 to 6 are known. Any other value shows "Unknown Status" in black.
+    ''' The six FlashItem codes are known. Any other value shows "Unknown Status" in black.
     ''' </summary>
     Private Function getStatusMessage(ByVal status As Byte) As Message
 
@@ -108,27 +108,27 @@ Public Class FlashListView
 
         Select Case status
 
-            Case 1
+            Case FlashListData.FlashItem.NotYetFlashed
                 msg.Text = "Not Yet Flashed"
                 msg.Color = Color.Black
 
-            Case 2
+            Case FlashListData.FlashItem.FlashInProgress
                 msg.Text = "Flash In Progress"
                 msg.Color = Color.Blue
 
-            Case 3
+            Case FlashListData.FlashItem.IPChangeFailed
                 msg.Text = "FLASH FAILED. IP Change failure."
                 msg.Color = Color.Red
 
-            Case 4
+            Case FlashListData.FlashItem.EraseFailed
                 msg.Text = "FLASH FAILED. Code erase failure."
                 msg.Color = Color.Red
 
-            Case 5
+            Case FlashListData.FlashItem.FileLoadFailed
                 msg.Text = "FLASH FAILED. Flash file load failure."
                 msg.Color = Color.Red
 
-            Case 6
+            Case FlashListData.FlashItem.FlashSuccess
                 msg.Text = "Flash Complete"
                 msg.Color = Color.Green
                 If (mFlashListData.FlashListComplete()) Then

@@ -40,10 +40,10 @@ Public Class FlashProgress
 
         FlashMessageLabel.Text = mLoader.GetFlashStateMessage()
         mState = mLoader.GetState()
-        ' Bit 4 means the flash has finished, so the form unhooks and disposes itself. The bit
-        ' stays set for FlashListData.DoFlash, which waits on it and clears it. Records are read
-        ' only while bit 2 is set.
-        If (mState(4)) Then
+        ' FLASH_COMPLETE means the flash has finished, so the form unhooks and disposes itself. The
+        ' bit stays set for FlashListData.DoFlash, which waits on it and clears it. Records are read
+        ' only while FLASH_IN_PROGRESS is set.
+        If (mState(Loader.FLASH_COMPLETE)) Then
 
             Done()
 
@@ -52,7 +52,7 @@ Public Class FlashProgress
 
             FlashProgressBar.Maximum = mLoader.getNumRecords()
 
-            If (mState(2)) Then
+            If (mState(Loader.FLASH_IN_PROGRESS)) Then
                 mRecordsFlashed = mLoader.viewNumRecordsFlashed()
                 ' Value outside Minimum..Maximum throws, so the count is clamped. With 200
                 ' records, a reported 205 shows as 200.

@@ -120,8 +120,8 @@ Public Class MainGUIForm
 
         mState = mLoader.GetState()
 
-        ' Disable the file button while the loader state bit 2 is set
-        If mState.Item(2) Then
+        ' Disable the file button while the loader state bit FLASH_IN_PROGRESS is set
+        If mState.Item(Loader.FLASH_IN_PROGRESS) Then
             FilenameButton.Enabled = False
         Else
             FilenameButton.Enabled = True
