@@ -124,7 +124,7 @@ Public Class FlashListData
         Dim str As String
         Dim i As Integer
         Dim errcount As Integer
-        Dim items(2) As String
+        Dim items() As String
         Dim sr As System.IO.StreamReader
 
         ' On a duplicate, entries read before it remain in FlashList.
@@ -175,7 +175,7 @@ Public Class FlashListData
             For Each item As FlashItem In FlashList
                 ' IPs are compared as exact text, before any comment is stripped.
                 If (item.IPAddr.Equals(items(0))) Then
-                    MessageBox.Show("Duplicate IP: " & items(0).ToString & _
+                    MessageBox.Show("Duplicate IP: " & items(0) & _
                                         ". Aborting flash list load.", _
                                         "Duplicate IP", MessageBoxButtons.OK)
                     sr.Close()
@@ -195,7 +195,7 @@ Public Class FlashListData
             'Check for duplicate filenames
             For Each item As FlashItem In FlashList
                 If (item.Filename.Equals(items(1))) Then
-                    MessageBox.Show("Duplicate Filename: " & items(1).ToString & _
+                    MessageBox.Show("Duplicate Filename: " & items(1) & _
                                         ". Aborting flash list load.", _
                                         "Duplicate Filename", MessageBoxButtons.OK)
                     sr.Close()

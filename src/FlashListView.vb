@@ -28,8 +28,7 @@ Public Class FlashListView
 
         ' Status changes reach the grid through OnUpdateStatus, which posts the redraw to the UI
         ' thread with BeginInvoke.
-        AddHandler mFlashListData.StatusChanged, _
-            New FlashListData.StatusChangedEventHandler(AddressOf OnUpdateStatus)
+        AddHandler mFlashListData.StatusChanged, AddressOf OnUpdateStatus
         Dim fli As FlashListData.FlashItem
         For Each fli In mFlashListData.FlashList
             FlashListGridView.Rows.Add(fli.IPAddr, fli.Filename, "")
@@ -47,8 +46,7 @@ Public Class FlashListView
     Public Sub Delete()
         ' A fresh delegate to the same method on this instance compares equal, so this removes the
         ' handler added in New.
-        RemoveHandler mFlashListData.StatusChanged, _
-              New FlashListData.StatusChangedEventHandler(AddressOf OnUpdateStatus)
+        RemoveHandler mFlashListData.StatusChanged, AddressOf OnUpdateStatus
         Dispose()
     End Sub
 

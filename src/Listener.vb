@@ -24,10 +24,10 @@ Public Class Listener
         StartListener()
         ' Blocks until the thread reports 1 (bound) or -1 (bind failed). On failure mInstance
         ' stays Nothing, so GetInstance returns Nothing.
-        While (Threading.Interlocked.Read(mListenerOnline) = 0)
+        While (Interlocked.Read(mListenerOnline) = 0)
             Thread.Sleep(1)
         End While
-        If (Threading.Interlocked.Read(mListenerOnline) = 1) Then
+        If (Interlocked.Read(mListenerOnline) = 1) Then
             mInstance = Me
         Else
             mInstance = Nothing
