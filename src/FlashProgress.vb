@@ -53,7 +53,7 @@ Public Class FlashProgress
             FlashProgressBar.Maximum = mLoader.getNumRecords()
 
             If (mState(Loader.FLASH_IN_PROGRESS)) Then
-                mRecordsFlashed = mLoader.viewNumRecordsFlashed()
+                mRecordsFlashed = mLoader.getNumRecordsFlashed()
                 ' Value outside Minimum..Maximum throws, so the count is clamped. With 200
                 ' records, a reported 205 shows as 200.
                 If (mRecordsFlashed > FlashProgressBar.Maximum) Then

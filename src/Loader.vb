@@ -151,11 +151,11 @@ Public Class Loader
         Return mFlashStateMessage
     End Function
     '----------------------------------------------------------------------------------
-    'viewNumRecordsFlashed() is called by Loader.GUI's FlashProgressChanged() handler
+    'getNumRecordsFlashed() is called by Loader.GUI's FlashProgressChanged() handler
     'to set the progress bar status
     'Pre-condition:     mNumRecordsFlashed is set accurately.
     'Post-condition:    mNumRecordsFlashed is returned
-    Public Function viewNumRecordsFlashed() As Integer
+    Public Function getNumRecordsFlashed() As Integer
         Return mNumRecordsFlashed
     End Function
     '-----------------------------------------------------------------------------------
@@ -218,7 +218,7 @@ Public Class Loader
                 ' The send socket is rebuilt only after the Listener is in place, so a bind
                 ' failure leaves the previous socket and endpoint untouched.
                 If Not mSendSocket Is Nothing Then mSendSocket.Close() 'close current socket
-                mSendEndPoint = New IPEndPoint(mSendAddress, mSendPort) 'create new socket
+                mSendEndPoint = New IPEndPoint(mSendAddress, mSendPort) 'create new endpoint
                 mSendSocket = New Socket(mSendEndPoint.AddressFamily, SocketType.Dgram, ProtocolType.Udp)
                 QueryICB2Version() 'query the ICB2 version
                 ' A new address discards the chosen file, so one must be picked again before
@@ -230,7 +230,7 @@ Public Class Loader
     End Function
     '----------------------------------------------------------------------------------------
     'ClearFilename() clears mFilename 
-    'Pre-condition:     mFilename contains a flash file or failure filename
+    'Pre-condition:     mFilename contains a flash filename
     'Post-condition:    mFilename is cleared
     Public Sub ClearFilename()
         mFilename = ""
@@ -253,7 +253,7 @@ Public Class Loader
     'Post-condition:    the filename is set, event raised
     Public Function SetFilename(ByVal file As String) As Boolean
         If My.Computer.FileSystem.FileExists(file) Then 'if the file exists
-            mFilename = file 'set name of failure file
+            mFilename = file 'set name of flash file
             RaiseEvent GUIDataChanged() 'raise GUIDataChanged event
             Return True
         End If
@@ -308,7 +308,7 @@ Public Class Loader
             ' A VB array bound is the upper index, so this holds Max(recordLength, 64) + 1 bytes,
             ' at least 65. Only recordLength + 1 of them are sent.
             Dim msgBuff(Math.Max(recordLength, 64)) As Byte                 'initialize the msgBuff large enough for the record
-            msgBuff(0) = SetHexRecord                                       'set mtBuff(0) to Set_Hex_Record type
+            msgBuff(0) = SetHexRecord                                       'set msgBuff(0) to SetHexRecord type
             Array.Copy(nextRecord, 1, msgBuff, 1, recordLength)             'copy the record into buff
             SendMessage(msgBuff, recordLength + 1)
         End If
@@ -345,7 +345,7 @@ Public Class Loader
     Public Event ShowProgressForm()                                     'defines ShowProgressFormEvent
 
     'singleton object
-    Private Shared mInstance As Loader = Nothing                        'One instance of the flasherClass
+    Private Shared mInstance As Loader = Nothing                        'One instance of the Loader class
 
     'Message Types
     Private Const TYPE_FLASH_LOADER As Byte = 127                       'Flash Loader message type
