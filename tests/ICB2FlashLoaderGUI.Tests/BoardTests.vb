@@ -1,6 +1,6 @@
 Imports System.Net
 
-''' <summary>Jobs 2 to 4: a board's address, its version, and writing one hex file to it.</summary>
+''' <summary>A board's address, its version, and writing one hex file to it.</summary>
 <Collection("Program")>
 Public Class BoardTests
 
@@ -24,7 +24,7 @@ Public Class BoardTests
 
     <Fact>
     Public Sub SetFilenameTakesAnExistingFileAndRefusesAMissingOne()
-        Dim hex As String = ProgramFixture.TempFile("job3.hex", ":00000001FF")
+        Dim hex As String = ProgramFixture.TempFile("select.hex", ":00000001FF")
 
         Assert.True(mLoader.SetFilename(hex))
         Assert.False(mLoader.SetFilename(hex & ".missing"))
@@ -38,7 +38,7 @@ Public Class BoardTests
         ' The blank line is no record and is not sent.
         Dim lines() As String = {":10000000112233445566778899AABBCCDDEEFF0011", "", ":10001000FFEEDDCCBBAA99887766554433221100FF", ":00000001FF"}
         Using board As New Board("127.0.0.12")
-            Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.12", "job4.hex", lines)
+            Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.12", "write.hex", lines)
 
             Assert.True(ProgramFixture.WaitFor(Function() mLoader.GetState()(Loader.FLASH_COMPLETE)))
             Assert.True(ProgramFixture.WaitFor(Function() progress.IsDisposed))
@@ -52,7 +52,7 @@ Public Class BoardTests
     <Fact>
     Public Sub ARecordOfAnInvalidTypeAbortsTheFlash()
         Using board As New Board("127.0.0.13")
-            Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.13", "job4-0A.hex", ":10000000112233445566778899AABBCCDDEEFF0011", ":0200000A1234AA", ":00000001FF")
+            Dim progress As FlashProgress = mProgram.WriteFileToFlash("127.0.0.13", "write-0A.hex", ":10000000112233445566778899AABBCCDDEEFF0011", ":0200000A1234AA", ":00000001FF")
 
             Assert.True(ProgramFixture.WaitFor(Function() mProgram.OnUI(Function() progress.FlashMessageLabel.Text) = "Invalid hex record type. Flash aborted."))
             Assert.True(mLoader.GetState()(Loader.FLASH_FAILED))

@@ -1,4 +1,4 @@
-''' <summary>Jobs 5 and 6: opening a flash list and flashing it from the Flash List View.</summary>
+''' <summary>Opening a flash list and flashing it from the Flash List View.</summary>
 <Collection("Program")>
 Public Class FlashListTests
 
@@ -28,7 +28,7 @@ Public Class FlashListTests
     <Fact>
     Public Sub OpeningAListShowsOneRowPerBoardLineNotYetFlashed()
         Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
-        Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job5.fls", "# boards", "127.0.0.21,a.hex", "", "127.0.0.22,b.hex" & vbTab & " # second"))
+        Dim view As FlashListView = Open(list, ProgramFixture.TempFile("open.fls", "# boards", "127.0.0.21,a.hex", "", "127.0.0.22,b.hex" & vbTab & " # second"))
 
         Assert.Equal({"127.0.0.21 a.hex Not Yet Flashed", "127.0.0.22 b.hex Not Yet Flashed"}, Rows(view))
         mProgram.OnUI(AddressOf list.Delete)
@@ -79,7 +79,7 @@ Public Class FlashListTests
     Public Sub StartFlashesTheBoardsOneAfterAnotherPastAFileThatFailsToLoad()
         Using second As New Board("127.0.0.24"), third As New Board("127.0.0.25")
             Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
-            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6.fls", "127.0.0.23,/nonexistent/job6.hex", Entry("127.0.0.24"), Entry("127.0.0.25")))
+            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("missing-file.fls", "127.0.0.23,/nonexistent/missing.hex", Entry("127.0.0.24"), Entry("127.0.0.25")))
 
             mProgram.OnUI(AddressOf view.StartButton.PerformClick)
             Assert.Equal("Abort", mProgram.OnUI(Function() view.StartButton.Text))
@@ -100,7 +100,7 @@ Public Class FlashListTests
     Public Sub AbortStopsBeforeTheNextBoard()
         Using first As New Board("127.0.0.26"), second As New Board("127.0.0.27")
             Dim list As FlashListData = mProgram.OnUI(Function() New FlashListData())
-            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("job6-abort.fls", Entry("127.0.0.26"), Entry("127.0.0.27")))
+            Dim view As FlashListView = Open(list, ProgramFixture.TempFile("abort.fls", Entry("127.0.0.26"), Entry("127.0.0.27")))
             mProgram.OnUI(AddressOf view.StartButton.PerformClick)
             Assert.True(ProgramFixture.WaitFor(Function() first.Lines.Contains("begin flash")))
 
